@@ -54,18 +54,21 @@ Public Class tFontCombo
         Dim B As Rectangle = New Rectangle
 
         B = e.Bounds
+        Dim ForeBrush As New SolidBrush(e.ForeColor)
 
         Try
             XmlItem = CType(Me.Items.Item(e.Index), ComboBoxFontItem)
-            e.Graphics.DrawString(XmlItem.Text, XmlItem.Font, New SolidBrush(e.ForeColor), B.Left, B.Top)
+            e.Graphics.DrawString(XmlItem.Text, XmlItem.Font, ForeBrush, B.Left, B.Top)
         Catch ex As Exception
             ' Index is -1 when no entry is selected and the edit area is drawn, so the current
             ' text is shown.
             If e.Index <> -1 Then
-                e.Graphics.DrawString(e.Index.ToString, e.Font, New SolidBrush(e.ForeColor), B.Left, B.Top)
+                e.Graphics.DrawString(e.Index.ToString, e.Font, ForeBrush, B.Left, B.Top)
             Else
-                e.Graphics.DrawString(Me.Text, e.Font, New SolidBrush(e.ForeColor), B.Left, B.Top)
+                e.Graphics.DrawString(Me.Text, e.Font, ForeBrush, B.Left, B.Top)
             End If
+        Finally
+            ForeBrush.Dispose()
         End Try
 
         MyBase.OnDrawItem(e)
