@@ -25,23 +25,23 @@ Public Class tFontCombo
     Private Sub LoadFonts()
         Me.Loading = True
         Dim tConverter As New FontConverter
-        Dim tFont As FontFamily
+        Dim tFamily As FontFamily
         Dim tItem As ComboBoxFontItem
 
         Try
-            For Each tFont In FontFamily.Families
+            For Each tFamily In FontFamily.Families
                 tItem = New ComboBoxFontItem
                 ' Families without a regular style are left out of the list.
-                If tFont.IsStyleAvailable(FontStyle.Regular) Then
-                    tItem.Text = tFont.Name
+                If tFamily.IsStyleAvailable(FontStyle.Regular) Then
+                    tItem.Text = tFamily.Name
                     ' The font is built from the family name alone, so each entry is drawn in
                     ' its own typeface.
-                    tItem.Font = CType(tConverter.ConvertFromString(tFont.Name), Font)
+                    tItem.Font = CType(tConverter.ConvertFromString(tFamily.Name), Font)
                     Me.Items.Add(tItem)
                 End If
             Next
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -50,15 +50,13 @@ Public Class tFontCombo
         e.DrawBackground()
         e.DrawFocusRectangle()
 
-        Dim XmlItem As New ComboBoxFontItem
-        Dim B As Rectangle = New Rectangle
-
-        B = e.Bounds
+        Dim FontItem As ComboBoxFontItem
+        Dim B As Rectangle = e.Bounds
         Dim ForeBrush As New SolidBrush(e.ForeColor)
 
         Try
-            XmlItem = CType(Me.Items.Item(e.Index), ComboBoxFontItem)
-            e.Graphics.DrawString(XmlItem.Text, XmlItem.Font, ForeBrush, B.Left, B.Top)
+            FontItem = CType(Me.Items.Item(e.Index), ComboBoxFontItem)
+            e.Graphics.DrawString(FontItem.Text, FontItem.Font, ForeBrush, B.Left, B.Top)
         Catch ex As Exception
             ' Index is -1 when no entry is selected and the edit area is drawn, so the current
             ' text is shown.
@@ -99,7 +97,7 @@ Public Class tFontCombo
                 Me.Font = CType(Converter.ConvertFromString(Me.Text), Font)
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
         MyBase.OnSelectedIndexChanged(e)
     End Sub
