@@ -58,7 +58,7 @@ namespace CustomControls.WinForms
 
                 if (Math.Abs(mNumChars - CurrentLength) > 1)
                 {
-                    for (int i = 0; i <= (this.Lines.Length - 1); i++)
+                    for (int i = 0; i < this.Lines.Length; i++)
                     {
                         ColorLineNumber(i);
                     }
@@ -114,7 +114,7 @@ namespace CustomControls.WinForms
                 // Stops repainting while the selection jumps between words; released in finally.
                 LockWindowUpdate(this.Handle.ToInt32());
                 LineStart = GetCharFromLineIndex(LineIndex);
-                Line = (this.Lines[LineIndex].Split((char)32, (char)9));
+                Line = this.Lines[LineIndex].Split(' ', '\t');
 
                 this.Select(LineStart, this.Lines[LineIndex].Length);
                 this.SelectionColor = mHighlighter.DefaultColor;
@@ -163,7 +163,7 @@ namespace CustomControls.WinForms
                     LineStart = LineStart + word.Length + 1;
                 }
             }
-            catch (Exception ex)
+            catch (Exception)
             {
             }
             finally
@@ -196,7 +196,7 @@ namespace CustomControls.WinForms
         {
             int LastLine = FirstVisibleLine() + (this.Height / this.Font.Height);
 
-            if ((LastLine > this.Lines.Length) | (LastLine == 0))
+            if ((LastLine > this.Lines.Length) || (LastLine == 0))
             {
                 LastLine = this.Lines.Length;
             }
